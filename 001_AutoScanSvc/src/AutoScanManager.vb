@@ -197,15 +197,15 @@ Public Class AutoScanManager
         ' The queue must exist before the reader handlers are attached and Connect is called,
         ' because those handlers push onto it.
         mEventQueue = New BlockingQueue(Of SysEvent)
-        ' Capacity is twice ScanCount, e.g. ScanCount 50 gives 100.
+        ' The tag timeout is twice ScanCount, e.g. ScanCount 50 gives 100 ms.
         mTagMgr = New RFIDTagManager(Settings.Default.ScanCount * 2)
         mLowerThreshold = Settings.Default.LowerThreshold
         mReaderCtrl = New M5eControl
-        mReaderCtrl.Config = Settings.Default.ReaderEquipmentCode
-        AddHandler mReaderCtrl.CommsStatusChanged, AddressOf OnCommsStatusChanged
-        AddHandler mReaderCtrl.ReaderStateChanged, AddressOf OnReaderStateChanged
-        AddHandler mReaderCtrl.TagsRead, AddressOf OnTagsRead
-        mReaderCtrl.Connect()
+        mReaderCtrl.TxPower = Settings.Default.ReaderEquipmentCode
+        AddHandler mReaderCtrl.ConnectionStatusChanged, AddressOf OnCommsStatusChanged
+        AddHandler mReaderCtrl.StatusChange, AddressOf OnReaderStateChanged
+        AddHandler mReaderCtrl.RFIDTagsRead, AddressOf OnTagsRead
+        mReaderCtrl.Start()
 
         Try
             mSerialPort = New RenleTro.Communications.SerialConnection(Settings.Default.ComPort,
@@ -224,8 +224,8 @@ Public Class AutoScanManager
         ' The reader is shut down before its handlers are removed.
         Shutdown(True, mReaderCtrl)
         If mReaderCtrl IsNot Nothing Then
-            RemoveHandler mReaderCtrl.CommsStatusChanged, AddressOf OnCommsStatusChanged
-            RemoveHandler mReaderCtrl.TagsRead, AddressOf OnTagsRead
+            RemoveHandler mReaderCtrl.ConnectionStatusChanged, AddressOf OnCommsStatusChanged
+            RemoveHandler mReaderCtrl.RFIDTagsRead, AddressOf OnTagsRead
         End If
 
         If mSerialPort IsNot Nothing Then
@@ -272,7 +272,7 @@ Public Class AutoScanManager
             End If
 
         Catch ex As Exception
-            Log.Error("Exception processing Event {0}: {1}", ex)
+            Log.Error("Exception processing Event {0}: {1}", Ev, ex)
         End Try
     End Sub
 
@@ -302,7 +302,7 @@ Public Class AutoScanManager
 
             RaiseEvent StateChanged(Me, mPrevState, mCurState)
         Catch ex As Exception
-            Log.Error("Exception transitioning to state '{0}': {1}", ex)
+            Log.Error("Exception transitioning to state '{0}': {1}", NewState, ex)
         End Try
     End Sub
 
@@ -320,7 +320,7 @@ Public Class AutoScanManager
             End Select
 
         Catch ex As Exception
-            Log.Error("Exception processing change to state '{0}': {1}", ex)
+            Log.Error("Exception processing change to state '{0}': {1}", mCurState, ex)
         End Try
     End Sub
     Private Sub ExitState()
@@ -338,7 +338,7 @@ Public Class AutoScanManager
             End Select
 
         Catch ex As Exception
-            Log.Error("Exception processing change out of state '{0}': {1}", ex)
+            Log.Error("Exception processing change out of state '{0}': {1}", mCurState, ex)
         End Try
     End Sub
 
@@ -373,7 +373,7 @@ Public Class AutoScanManager
 
     Private Sub UpdateReaderConfig()
         ' Reads Settings, so ReaderEquipmentCode must already be stored there.
-        mReaderCtrl.Config = Settings.Default.ReaderEquipmentCode
+        mReaderCtrl.TxPower = Settings.Default.ReaderEquipmentCode
     End Sub
 
     Private Sub RestartSerialPort()
@@ -411,7 +411,7 @@ Public Class AutoScanManager
 
             ' Weak reads never reach here. The send below may still find no open port, and then
             ' nothing goes out for this tag.
-            Select Case mTagMgr.TagSeen(tag.Id)
+            Select Case mTagMgr.UpsertTag(tag.Id)
                 Case RFIDTagManager.TagType.NewTag, RFIDTagManager.TagType.NewPalette
                     If awc IsNot Nothing Then
                         SendTag(awc.ToString)
@@ -488,8 +488,8 @@ Public Class AutoScanManager
             changed = True
             Settings.Default.ScanCount = mScanConfig.ScanCount
 
-            ' Kept at twice ScanCount, matching the size set in InitializeSystem.
-            mTagMgr.MaxSize = Settings.Default.ScanCount * 2
+            ' Kept at twice ScanCount, matching the timeout set in InitializeSystem.
+            mTagMgr.TagTimeout_ms = Settings.Default.ScanCount * 2
         End If
 
         ' Settings are saved once for all changes, and only when one of them differed.

@@ -66,11 +66,11 @@ Public Class AutoScanService
 
         ' relay sys events to services callback channels 
         Select Case ce.EventCode
-            Case AutoScanManager.SysEventCode.EventData
+            Case AutoScanManager.SysEventCode.TagRead
                 'A DLL (Event Promulgator) must have posted a data request ..
 
                 'Try to cast EventContent specifically\precisely to 'List(Of RFIDTag)'
-                Dim tagList = TryCast(ce.EventContext, List(Of RFIDTag))
+                Dim tagList = TryCast(ce.Data, List(Of RFIDTag))
                 ' Content of any other type is ignored and sends nothing.
                 If tagList Is Nothing Then Exit Select 'exit Select if undefined (or not the expected type) here
 

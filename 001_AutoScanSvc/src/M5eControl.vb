@@ -204,7 +204,7 @@ Public Class M5eControl
       Try
         ' The wait paces each pass at 250 ms and doubles as the stop check. A stop request ends
         ' the loop before any further reader I/O.
-        If Me.StopThreadRequested.WaitOne(ThreadSleep, False) Then
+        If Me.ShutDownEvent.WaitOne(ThreadSleep, False) Then
           done = True
           Continue Do
         End If

@@ -3,6 +3,15 @@ Imports System.Threading
 Public Class RFIDTagManager
     Private Const timerInterval = 60000
 
+    ''' <summary>
+    ''' The codes UpsertTag returns.
+    ''' </summary>
+    Public Enum TagType As Integer
+        NewPalette = 0
+        OldTag = 1
+        NewTag = 2
+    End Enum
+
     Public Sub New(TagTimeout_ms As Integer)
         Me.TagTimeout_ms = TagTimeout_ms
         m_TagLocations = New SortedDictionary(Of String, TagRecord)()
