@@ -34,7 +34,7 @@ Namespace Communications
         ''' Opens the port; throws when its device file does not exist.
         ''' </summary>
         Public Sub Start()
-            mStream = New FileStream(mPortName, FileMode.Open, FileAccess.Write)
+            mStream = New FileStream(mPortName, FileMode.Open, FileAccess.Write, FileShare.ReadWrite)
         End Sub
 
         Public Sub Start(PortName As String, BaudRate As Integer, Parity As Integer, DataBits As Integer, StopBits As Integer, FlowControl As Integer)

@@ -86,7 +86,7 @@ Public Class AutoScanService
                             'Push tag %tgi% to Callback endpoint %cb%
                             cb.TagRead(tgi.GUID)
 
-                        Catch ex As CommunicationException
+                        Catch ex As Exception When TypeOf ex Is CommunicationException OrElse TypeOf ex Is ObjectDisposedException
                             ' A failed client is logged at Trace and marked for removal, and
                             ' delivery to the other clients goes on.
                             Common.Log(LogLevel.Trace, String.Format("ChannelException: {0}" + vbCrLf + "StackTrace: {1}", ex.Message, ex.StackTrace))
