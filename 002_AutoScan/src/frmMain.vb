@@ -10,7 +10,7 @@ Public Class frmMain
     ''' Must match the installed service name exactly; it is used both to start the monitor and to
     ''' filter its status events.
     ''' </summary>
-    Private Const SERVICENAME As String = "CabineTRACK AutoScan Service"
+    Private Const SERVICENAME As String = "AutoScanSvc"
 
     'private fields
     Private _monitor As RenleTro.Utility.ServiceMonitor
@@ -170,11 +170,11 @@ Public Class frmMain
                                                         ' These conversions rely on the three IsValid checks
                                                         ' above having passed; reordering them would let
                                                         ' CDbl, CSByte or CInt throw on bad text.
-                                                        _scanConfig.RfidPower = CDbl(Me.RfidPowerTextBox.Text)
-                                                        _scanConfig.RxSensitivity = CSByte(Me.RxSensitivityTextBox.Text)
-                                                        _scanConfig.TagTimeout = CInt(Me.TagTimeoutTextBox.Text)
+                                                        _scanConfig.ReaderEquipmentCode = CDbl(Me.RfidPowerTextBox.Text)
+                                                        _scanConfig.LowerThreshold = CSByte(Me.RxSensitivityTextBox.Text)
+                                                        _scanConfig.ScanCount = CInt(Me.TagTimeoutTextBox.Text)
 
-                                                        _scanConfig.PortName = Me.PortNameComboBox.SelectedItem.ToString()
+                                                        _scanConfig.ComPort = Me.PortNameComboBox.SelectedItem.ToString()
                                                         _scanConfig.BaudRate = CInt(Me.BaudRateComboBox.SelectedItem)
                                                         _scanConfig.DataBits = CInt(Me.DataBitsComboBox.SelectedItem)
                                                         ' Parity, StopBits and Handshake are stored as the
@@ -183,7 +183,7 @@ Public Class frmMain
                                                         ' to the service.
                                                         _scanConfig.Parity = Me.ParityComboBox.SelectedIndex
                                                         _scanConfig.StopBits = Me.StopBitsComboBox.SelectedIndex
-                                                        _scanConfig.Handshake = Me.HandshakeComboBox.SelectedIndex
+                                                        _scanConfig.FlowControl = Me.HandshakeComboBox.SelectedIndex
 
                                                         If Not _proxy.SendScanConfig(_scanConfig) Then
                                                             MessageBox.Show("Unable to store requested Config")
@@ -294,18 +294,18 @@ Public Class frmMain
         If Not _scanConfig Is Nothing Then
             ' FindStringExact returns -1 when the stored port or rate is not in the list, which
             ' leaves the box unselected and makes Set refuse until a value is picked.
-            Me.PortNameComboBox.SelectedIndex = Me.PortNameComboBox.FindStringExact(_scanConfig.PortName)
+            Me.PortNameComboBox.SelectedIndex = Me.PortNameComboBox.FindStringExact(_scanConfig.ComPort)
             Me.BaudRateComboBox.SelectedIndex = Me.BaudRateComboBox.FindStringExact(_scanConfig.BaudRate.ToString())
             Me.DataBitsComboBox.SelectedIndex = Me.DataBitsComboBox.FindStringExact(_scanConfig.DataBits.ToString())
             ' Parity, StopBits and Handshake are set straight from the config index, so a value
             ' outside the item list makes the ComboBox throw ArgumentOutOfRangeException.
             Me.ParityComboBox.SelectedIndex = _scanConfig.Parity
             Me.StopBitsComboBox.SelectedIndex = _scanConfig.StopBits
-            Me.HandshakeComboBox.SelectedIndex = _scanConfig.Handshake
+            Me.HandshakeComboBox.SelectedIndex = _scanConfig.FlowControl
 
-            Me.RfidPowerTextBox.Text = _scanConfig.RfidPower.ToString()
-            Me.RxSensitivityTextBox.Text = _scanConfig.RxSensitivity.ToString()
-            Me.TagTimeoutTextBox.Text = _scanConfig.TagTimeout.ToString()
+            Me.RfidPowerTextBox.Text = _scanConfig.ReaderEquipmentCode.ToString()
+            Me.RxSensitivityTextBox.Text = _scanConfig.LowerThreshold.ToString()
+            Me.TagTimeoutTextBox.Text = _scanConfig.ScanCount.ToString()
         Else
             Me.PortNameComboBox.SelectedIndex = -1
             Me.BaudRateComboBox.SelectedIndex = -1
