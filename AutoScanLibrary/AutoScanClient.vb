@@ -30,18 +30,12 @@ Public Class AutoScanClient
     End Property
 
     Private Sub New()
-        ' Under Mono, WCF hands a duplex channel's replies to the SynchronizationContext it was opened
-        ' in, so a UI thread that waits for a reply would never get it: the channel is opened outside
-        ' that context.
         Dim factory As New DuplexChannelFactory(Of IAutoScanService)(New InstanceContext(Me), "AutoScanService")
-        SynchronizationContext.SetSynchronizationContext(Nothing)
         Try
             mChannel = factory.CreateChannel()
             mChannel.RegisterForTagRead()
         Catch ex As Exception
             Failed(ex)
-        Finally
-            SynchronizationContext.SetSynchronizationContext(mContext)
         End Try
     End Sub
 

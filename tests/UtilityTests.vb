@@ -1,6 +1,5 @@
 Imports AutoScan
 Imports AutoScanLibrary
-Imports System.Windows.Forms
 
 Public Class UtilityTests
     Implements IDisposable
@@ -81,6 +80,32 @@ Public Class UtilityTests
         Assert.Null(replaced.GetScanConfig())
         Assert.NotNull(message)
         Assert.False(replaced.SendScanConfig(New ScanConfig()))
+    End Sub
+
+    <Fact>
+    Public Sub UpgradeRunsOnceAndDebugLoggingChoosesTheLogLevel()
+        Dim log As New StringWriter()
+        Console.SetError(log)
+        Try
+            Global.AutoScan.My.MySettings.Default.SettingsUpgraded = False
+            Global.AutoScan.My.MySettings.Default.DebugLogging = True
+            mForm.Show()
+            Assert.True(Global.AutoScan.My.MySettings.Default.SettingsUpgraded)
+            RenleTro.Logger.Log(RenleTro.Logger.LogLevel.Debug, "first")
+
+            Global.AutoScan.My.MySettings.Default.DebugLogging = True
+            Using second As New frmMain()
+                second.Show()
+            End Using
+            RenleTro.Logger.Log(RenleTro.Logger.LogLevel.Debug, "second")
+        Finally
+            Console.SetError(New StreamWriter(Console.OpenStandardError()) With {.AutoFlush = True})
+            Global.AutoScan.My.MySettings.Default.DebugLogging = False
+            Global.AutoScan.My.MySettings.Default.Save()
+        End Try
+        ' The first load upgraded, which reloaded DebugLogging as saved (False); the second kept it.
+        Assert.DoesNotContain("Debug first", log.ToString())
+        Assert.Contains("Debug second", log.ToString())
     End Sub
 
     <Fact>

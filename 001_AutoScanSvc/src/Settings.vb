@@ -4,20 +4,9 @@ Imports System.Configuration
 ''' The service's scan settings. They are user scoped, so Save keeps what SetConfig changes.
 ''' </summary>
 Public NotInheritable Class Settings
-    Inherits ApplicationSettingsBase
+    Inherits AutoScanLibrary.UserSettings
 
     Public Shared ReadOnly Property [Default] As Settings = CType(Synchronized(New Settings()), Settings)
-
-    ''' <summary>
-    ''' Mono writes a setting that was not set since it was loaded as an empty value, so each one is set
-    ''' again before saving.
-    ''' </summary>
-    Public Overrides Sub Save()
-        For Each value As SettingsPropertyValue In PropertyValues
-            value.PropertyValue = value.PropertyValue
-        Next
-        MyBase.Save()
-    End Sub
 
     <UserScopedSetting(), DefaultSettingValue("20")>
     Public Property ReaderEquipmentCode As Double
