@@ -60,15 +60,13 @@ Namespace FTDI
     End Class
 
     ''' <summary>
-    ''' A link to the device with this serial number; the line settings are kept, not applied.
+    ''' A link to the device with this serial number; the line settings are not applied.
     ''' </summary>
     Public Class FTDIUSBConnection
         Public ReadOnly DevicePath As String
-        Public ReadOnly BaudRate As UInteger
 
         Public Sub New(SerialNumber As String, BaudRate As UInteger, DataBits As FTDI.Data_Bits, Parity As FTDI.Parity, StopBits As FTDI.Stop_Bits)
             Me.DevicePath = FTDI.DevicePath(SerialNumber)
-            Me.BaudRate = BaudRate
         End Sub
     End Class
 

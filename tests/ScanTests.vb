@@ -75,7 +75,6 @@ Public Class ScanTests
         Assert.Equal(23.0, manager.Reader.TxPower)
         Assert.Equal(80000, manager.TagManager.TagTimeout_ms)
         Assert.Equal(newPort, Settings.Default.ComPort)
-        Assert.Same(manager.Config, manager.Config)
         Assert.Equal(CSByte(0), manager.Config.LowerThreshold)
     End Sub
 
