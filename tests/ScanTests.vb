@@ -81,13 +81,19 @@ Public Class ScanTests
     <Fact>
     Public Sub ReaderReconnectsWhenItsFileComesBack()
         Dim readers As String = NewReaders()
+        Dim log As New StringWriter()
+        Console.SetError(TextWriter.Synchronized(log))
         StartManager()
+        Assert.True(WaitUntil(Function() log.ToString().Contains("read TxPower 2000")))
+        log.GetStringBuilder().Clear()
         Dim reader As String = Path.Combine(readers, "RDR0001")
         File.Delete(reader)
         Threading.Thread.Sleep(700)
         File.WriteAllText(reader, "E20000000000000000000004 8")
 
         Assert.True(WaitUntil(Function() ReadShared(mPort).Contains("MAThing=E20000000000000000000004")))
+        ' The reconnected reader is given its settings again.
+        Assert.True(WaitUntil(Function() log.ToString().Contains("read TxPower 2000")))
     End Sub
 
     <Fact>

@@ -34,18 +34,26 @@ Public Class UtilityTests
 
     <Fact>
     Public Sub WindowFollowsTheServiceAndShowsItsConfigAndLiveTags()
-        NewReaders("E20000000000000000000007 9")
+        NewReaders("E20000000000000000000007 9", "E20000000000000000000008 9")
         Using service As New MonoService()
-            service.Start(New TagCollector())
+            Dim direct As IAutoScanService = service.Start(New TagCollector())
+            Dim config As ScanConfig = direct.GetConfig()
+            config.StopBits = IO.Ports.StopBits.OnePointFive
+            direct.SetConfig(config)
             mForm.Show()
             Assert.True(WaitUntil(Function() mForm.ServiceStatusLabel.Text = "Service: Running" AndAlso mForm.SetConfigButton.Enabled, 3000))
             Assert.Equal("20", mForm.RfidPowerTextBox.Text)
             Assert.Equal("9600", mForm.BaudRateComboBox.Text)
             Assert.Equal(0, mForm.ParityComboBox.SelectedIndex)
+            Assert.Equal("1.5", mForm.StopBitsComboBox.Text)
             ' The reader's tag goes on top of a full list, which keeps its cap.
             mForm.TagListBox.Items.AddRange(Enumerable.Range(1, 501).Select(Function(i) CObj("old " & i)).ToArray())
             Assert.True(WaitUntil(Function() mForm.TagListBox.Items(0).Equals("E20000000000000000000007")))
             Assert.Equal(501, mForm.TagListBox.Items.Count)
+            ' Running reported again adds no second handler: each read goes in once, the two tags in turn.
+            CObj(GetType(frmMain).GetField("_monitor", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(mForm)).Refresh()
+            WaitUntil(Function() False, 2000)
+            Assert.NotEqual(mForm.TagListBox.Items(0), mForm.TagListBox.Items(1))
 
             mForm.RfidPowerTextBox.Text = ""
             mForm.GetConfigButton.PerformClick()

@@ -225,6 +225,7 @@ Public Class AutoScanManager
         Shutdown(True, mReaderCtrl)
         If mReaderCtrl IsNot Nothing Then
             RemoveHandler mReaderCtrl.ConnectionStatusChanged, AddressOf OnCommsStatusChanged
+            RemoveHandler mReaderCtrl.StatusChange, AddressOf OnReaderStateChanged
             RemoveHandler mReaderCtrl.RFIDTagsRead, AddressOf OnTagsRead
         End If
 

@@ -43,7 +43,9 @@ Public Class AutoScanService
 
         If callback IsNot Nothing Then
             ' Duplicates are not checked, so a client that registers twice gets every tag twice.
-            mCallbackList.Add(callback)
+            SyncLock mCallbackList
+                mCallbackList.Add(callback)
+            End SyncLock
         End If
 
     End Sub
@@ -74,42 +76,44 @@ Public Class AutoScanService
                 ' Content of any other type is ignored and sends nothing.
                 If tagList Is Nothing Then Exit Select 'exit Select if undefined (or not the expected type) here
 
-                'Iterate over each tag within tagList
-                For Each tgi As RFIDTag In tagList
+                'Iterate over each tag within tagList; registration waits until delivery is done
+                SyncLock mCallbackList
+                    For Each tgi As RFIDTag In tagList
 
-                    'Iterate over each registered callback endpoint
-                    For Each cb In mCallbackList
+                        'Iterate over each registered callback endpoint
+                        For Each cb In mCallbackList
 
-                        'Attempt to deliver each tag to each registered callback endpoint
-                        Try
-
-                            'Push tag %tgi% to Callback endpoint %cb%
-                            cb.TagRead(tgi.GUID)
-
-                        Catch ex As Exception When TypeOf ex Is CommunicationException OrElse TypeOf ex Is ObjectDisposedException
-                            ' A failed client is logged at Trace and marked for removal, and
-                            ' delivery to the other clients goes on.
-                            Common.Log(LogLevel.Trace, String.Format("ChannelException: {0}" + vbCrLf + "StackTrace: {1}", ex.Message, ex.StackTrace))
-
-                            'Mark callback endpoint %cb% as invalid; it is removed once the iteration is done
-                            mScanReg.Add(cb)
-                        End Try
-                    Next   'For Each cb In mCallbackList
-
-                    'Remove invalid callback endpoints from %mCallbackList%
-                    If mScanReg.Count > 0 Then
-                        ' Removal waits until the callback loop ends, because changing a List
-                        ' during For Each throws InvalidOperationException.
-                        For Each invalidCb In mScanReg
+                            'Attempt to deliver each tag to each registered callback endpoint
                             Try
-                                mCallbackList.Remove(invalidCb)
-                            Catch ex As Exception
+
+                                'Push tag %tgi% to Callback endpoint %cb%
+                                cb.TagRead(tgi.GUID)
+
+                            Catch ex As Exception When TypeOf ex Is CommunicationException OrElse TypeOf ex Is ObjectDisposedException OrElse TypeOf ex Is TimeoutException
+                                ' A failed or timed-out client is logged at Trace and marked for removal, and
+                                ' delivery to the other clients goes on.
+                                Common.Log(LogLevel.Trace, String.Format("ChannelException: {0}" + vbCrLf + "StackTrace: {1}", ex.Message, ex.StackTrace))
+
+                                'Mark callback endpoint %cb% as invalid; it is removed once the iteration is done
+                                mScanReg.Add(cb)
                             End Try
-                        Next
-                        ' Cleared so the next tag starts with no pending removals.
-                        mScanReg.Clear()
-                    End If
-                Next   'send data
+                        Next   'For Each cb In mCallbackList
+
+                        'Remove invalid callback endpoints from %mCallbackList%
+                        If mScanReg.Count > 0 Then
+                            ' Removal waits until the callback loop ends, because changing a List
+                            ' during For Each throws InvalidOperationException.
+                            For Each invalidCb In mScanReg
+                                Try
+                                    mCallbackList.Remove(invalidCb)
+                                Catch ex As Exception
+                                End Try
+                            Next
+                            ' Cleared so the next tag starts with no pending removals.
+                            mScanReg.Clear()
+                        End If
+                    Next   'send data
+                End SyncLock
             Case Else
         End Select
     End Sub

@@ -156,6 +156,7 @@ Public Class M5eControl
     End Get
     Set(value As Antennas)
       Me.mAntenna = value
+      Me.mConfigurationChanged = True
     End Set
   End Property ' Antenna
 
@@ -165,6 +166,7 @@ Public Class M5eControl
     End Get
     Set(value As C1G2.Session)
       Me.mGen2Session = value
+      Me.mConfigurationChanged = True
     End Set
   End Property ' Gen2Session
 
@@ -174,6 +176,7 @@ Public Class M5eControl
     End Get
     Set(value As C1G2.Target)
       Me.mGen2Target = value
+      Me.mConfigurationChanged = True
     End Set
   End Property ' Gen2Target
 
@@ -186,6 +189,7 @@ Public Class M5eControl
       ' passes.
       If value >= 0 AndAlso value <= 12 Then
         Me.mGen2StartingQ = value
+        Me.mConfigurationChanged = True
       End If
     End Set
   End Property ' Gen2StartingQ
@@ -220,7 +224,7 @@ Public Class M5eControl
       Catch E As Exception
         Me.SetState(CtrlState.Faulted)
         Logger.Log(LogLevel.error, "Exception in M5eControl.ExecMain: {0}]", ExceptionDescription(E))
-        System.Diagnostics.Debugger.Break()
+        If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
       End Try
     Loop Until done
 
@@ -306,12 +310,15 @@ Public Class M5eControl
       End If
 
       If CfgSuccess Then
+        Me.mConfigurationChanged = True
         RaiseEvent ConnectionStatusChanged(True)
         RaiseEvent ReaderInformationChange(Me, Me.mMercuryComm.ReaderInfo)
       Else
         If Me.mMercuryComm.IsConnected Then
           Me.mMercuryComm.Disconnect()
         End If
+        RaiseEvent ConnectionStatusChanged(False)
+        Me.SetState(CtrlState.Faulted)
       End If
     End If
 
@@ -398,8 +405,8 @@ Public Class M5eControl
     Dim SessionSuccess As Boolean = Me.mMercuryComm.SetProtocolParameter(ProtocolValue.Gen2, &H0, NoOption, CByte(Me.mGen2Session))
     Me.mMercuryComm.SetProtocolParameter(ProtocolValue.Gen2, &H2, CByte(1), NoOption)
     Dim TargetSuccess As Boolean = Me.mMercuryComm.SetProtocolParameter(ProtocolValue.Gen2, &H1, CByte(1), CByte(Me.mGen2Target))
-    Me.mMercuryComm.SetProtocolParameter(ProtocolValue.Gen2, &H12, NoOption, CByte(0))
-    ' Cleared whatever the Set calls returned. Only a new TxPower assignment sets the flag again.
+    Me.mMercuryComm.SetProtocolParameter(ProtocolValue.Gen2, &H12, NoOption, Me.mGen2StartingQ)
+    ' Cleared whatever the Set calls returned. A new setting or a new connection sets the flag again.
     Me.mConfigurationChanged = False
   End Sub ' DoApplyConfiguration
 
@@ -466,7 +473,7 @@ Public Class M5eControl
     Catch E As Exception
       Logger.Log(LogLevel.error, "Exception in DoGen2Inventory: {0}]", ExceptionDescription(E))
       Me.SetState(CtrlState.Faulted)
-      System.Diagnostics.Debugger.Break()
+      If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
     End Try
 
     ' Raised after every pass, including failures and exceptions. Listeners get an empty list when
@@ -491,7 +498,7 @@ Public Class M5eControl
       Reader = Nothing
     Catch E As Exception
       success = False
-      System.Diagnostics.Debugger.Break()
+      If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
     End Try
 
     Return success

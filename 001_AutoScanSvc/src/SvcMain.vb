@@ -101,6 +101,7 @@ Public Class SvcMain
         ' Add code here to perform any tear-down necessary to stop your service.
         Me.EventLog.WriteEntry("OnStop", EventLogEntryType.Information)
         mAutoScanMgr.Stop(20)
+        Me.mHost.Close()
     End Sub
 
 #End Region

@@ -95,6 +95,9 @@ Public Class frmMain
                 If _monitor.State = ServiceProcess.ServiceControllerStatus.Running Then
                     UpdateStatusItem(Me.ServiceStatusLabel, "Service", True)
                     _proxy = AutoScanClient.instance
+                    ' The instance is the same while the service runs: its handlers are added once.
+                    RemoveHandler _proxy.StatusUpdate, AddressOf OnStatusChanged
+                    RemoveHandler _proxy.TagScanned, AddressOf OnTagScanned
                     AddHandler _proxy.StatusUpdate, AddressOf OnStatusChanged
                     AddHandler _proxy.TagScanned, AddressOf OnTagScanned
                     ' The config is fetched on every Running notification, so the fields show what
@@ -215,8 +218,8 @@ Public Class frmMain
 
         Me.StopBitsComboBox.Items.Clear()
         ' Items are matched by position on save and load, so inserting or reordering entries in
-        ' these three lists changes the stored meaning.
-        Me.StopBitsComboBox.Items.AddRange(New Object() {0, 1, 1.5, 2})
+        ' these three lists changes the stored meaning. Each index is the System.IO.Ports value.
+        Me.StopBitsComboBox.Items.AddRange(New Object() {0, 1, 2, 1.5})
 
         Me.ParityComboBox.Items.Clear()
         Me.ParityComboBox.Items.AddRange(New Object() {"None", "Odd", "Even", "Mark", "Space"})
