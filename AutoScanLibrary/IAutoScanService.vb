@@ -20,7 +20,7 @@ Public Interface IAutoScanService
 End Interface
 
 ''' <summary>
-''' One-way, so a slow client never holds up the service's manager thread.
+''' One-way, so the service does not wait for a client to handle a tag.
 ''' </summary>
 Public Interface IAutoScanServiceCallback
 

@@ -1,27 +1,17 @@
 ' Stand-in for the maker's RenleTro serial line class, which cannot be had. Mono's SerialPort cannot
 ' open a pseudo-terminal, so this writes to the port's device file through a FileStream; the line
-' settings are kept, not applied.
+' settings are not applied.
 Namespace Communications
 
     Public Class SerialConnection
         Private mStream As FileStream
         Private mPortName As String
-        Private mBaudRate, mParity, mDataBits, mStopBits, mFlowControl As Integer
 
         Public Sub New()
         End Sub
 
         Public Sub New(PortName As String, BaudRate As Integer, Parity As Integer, DataBits As Integer, StopBits As Integer, FlowControl As Integer)
-            SetLine(PortName, BaudRate, Parity, DataBits, StopBits, FlowControl)
-        End Sub
-
-        Private Sub SetLine(PortName As String, BaudRate As Integer, Parity As Integer, DataBits As Integer, StopBits As Integer, FlowControl As Integer)
             mPortName = PortName
-            mBaudRate = BaudRate
-            mParity = Parity
-            mDataBits = DataBits
-            mStopBits = StopBits
-            mFlowControl = FlowControl
         End Sub
 
         Public ReadOnly Property IsOpen As Boolean
@@ -38,7 +28,7 @@ Namespace Communications
         End Sub
 
         Public Sub Start(PortName As String, BaudRate As Integer, Parity As Integer, DataBits As Integer, StopBits As Integer, FlowControl As Integer)
-            SetLine(PortName, BaudRate, Parity, DataBits, StopBits, FlowControl)
+            mPortName = PortName
             Start()
         End Sub
 

@@ -32,7 +32,7 @@ Partial Class frmEnterPassword
         '
         Me.PasswordLabel.AutoSize = True
         Me.PasswordLabel.Location = New System.Drawing.Point(12, 15)
-        Me.PasswordLabel.Name = "lblPassword"
+        Me.PasswordLabel.Name = "PasswordLabel"
         Me.PasswordLabel.Size = New System.Drawing.Size(56, 13)
         Me.PasswordLabel.TabIndex = 0
         Me.PasswordLabel.Text = "Password:"
@@ -40,7 +40,7 @@ Partial Class frmEnterPassword
         'PasswordTextBox
         '
         Me.PasswordTextBox.Location = New System.Drawing.Point(74, 12)
-        Me.PasswordTextBox.Name = "txtPassword"
+        Me.PasswordTextBox.Name = "PasswordTextBox"
         Me.PasswordTextBox.Size = New System.Drawing.Size(198, 20)
         Me.PasswordTextBox.TabIndex = 1
         Me.PasswordTextBox.UseSystemPasswordChar = True
@@ -49,7 +49,7 @@ Partial Class frmEnterPassword
         '
         Me.OkButton.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.OkButton.Location = New System.Drawing.Point(116, 44)
-        Me.OkButton.Name = "btnOK"
+        Me.OkButton.Name = "OkButton"
         Me.OkButton.Size = New System.Drawing.Size(75, 23)
         Me.OkButton.TabIndex = 2
         Me.OkButton.Text = "OK"
@@ -59,7 +59,7 @@ Partial Class frmEnterPassword
         '
         Me.CancelDialogButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.CancelDialogButton.Location = New System.Drawing.Point(197, 44)
-        Me.CancelDialogButton.Name = "btnCancel"
+        Me.CancelDialogButton.Name = "CancelDialogButton"
         Me.CancelDialogButton.Size = New System.Drawing.Size(75, 23)
         Me.CancelDialogButton.TabIndex = 3
         Me.CancelDialogButton.Text = "Cancel"
