@@ -4,7 +4,6 @@ Imports RenleTro.Threading
 
 Imports RenleTro.Utility
 Imports RenleTro.RFID.ThingMagic.C1G2
-Imports RenleTro.Reflection
 
 Imports AutoScanLibrary
 Imports RenleTro.CabineTRACK.AWC

@@ -1,7 +1,6 @@
 Imports System.ServiceModel
 Imports AutoScanLibrary
 Imports RenleTro.Logger
-Imports AutoScanLibrary.AutoAWC
 Imports RenleTro.RFID.ThingMagic.C1G2
 
 ''' <summary>
