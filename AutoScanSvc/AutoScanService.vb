@@ -19,7 +19,7 @@ Public Class AutoScanService
     Private ReadOnly ScanMgr As AutoScanManager
     '----------------------------------------------------------
 
-    Private Shared mScanReg As New List(Of IAutoScanServiceCallback) 'static list of invalid channels
+    Private Shared mInvalidCallbacks As New List(Of IAutoScanServiceCallback) 'static list of invalid channels
 
     Public Sub New(ScanMgr As AutoScanManager)
 
@@ -63,21 +63,21 @@ Public Class AutoScanService
         End If
     End Sub
 
-    Private Sub ScanMgr_OnEventProcessed(cm As AutoScanManager, cs As AutoScanManager.SysState, ce As AutoScanManager.SysEvent)
+    Private Sub ScanMgr_OnEventProcessed(SysMgr As AutoScanManager, CurState As AutoScanManager.SysState, Ev As AutoScanManager.SysEvent)
 
         ' relay sys events to services callback channels 
-        Select Case ce.EventCode
+        Select Case Ev.EventCode
             Case AutoScanManager.SysEventCode.TagRead
                 'A DLL (Event Promulgator) must have posted a data request ..
 
                 'Try to cast EventContent specifically\precisely to 'List(Of RFIDTag)'
-                Dim tagList = TryCast(ce.Data, List(Of RFIDTag))
+                Dim tagList = TryCast(Ev.Data, List(Of RFIDTag))
                 ' Content of any other type is ignored and sends nothing.
                 If tagList Is Nothing Then Exit Select 'exit Select if undefined (or not the expected type) here
 
                 'Iterate over each tag within tagList; registration waits until delivery is done
                 SyncLock mCallbackList
-                    For Each tgi As RFIDTag In tagList
+                    For Each tag As RFIDTag In tagList
 
                         'Iterate over each registered callback endpoint
                         For Each cb In mCallbackList
@@ -85,8 +85,8 @@ Public Class AutoScanService
                             'Attempt to deliver each tag to each registered callback endpoint
                             Try
 
-                                'Push tag %tgi% to Callback endpoint %cb%
-                                cb.TagRead(tgi.GUID)
+                                'Push tag %tag% to Callback endpoint %cb%
+                                cb.TagRead(tag.GUID)
 
                             Catch ex As Exception When TypeOf ex Is CommunicationException OrElse TypeOf ex Is ObjectDisposedException OrElse TypeOf ex Is TimeoutException
                                 ' A failed or timed-out client is logged at Trace and marked for removal, and
@@ -94,22 +94,22 @@ Public Class AutoScanService
                                 Common.Log(LogLevel.Trace, String.Format("ChannelException: {0}" + vbCrLf + "StackTrace: {1}", ex.Message, ex.StackTrace))
 
                                 'Mark callback endpoint %cb% as invalid; it is removed once the iteration is done
-                                mScanReg.Add(cb)
+                                mInvalidCallbacks.Add(cb)
                             End Try
                         Next   'For Each cb In mCallbackList
 
                         'Remove invalid callback endpoints from %mCallbackList%
-                        If mScanReg.Count > 0 Then
+                        If mInvalidCallbacks.Count > 0 Then
                             ' Removal waits until the callback loop ends, because changing a List
                             ' during For Each throws InvalidOperationException.
-                            For Each invalidCb In mScanReg
+                            For Each invalidCb In mInvalidCallbacks
                                 Try
                                     mCallbackList.Remove(invalidCb)
                                 Catch ex As Exception
                                 End Try
                             Next
                             ' Cleared so the next tag starts with no pending removals.
-                            mScanReg.Clear()
+                            mInvalidCallbacks.Clear()
                         End If
                     Next   'send data
                 End SyncLock
