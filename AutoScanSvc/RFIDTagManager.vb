@@ -48,21 +48,21 @@ Public Class RFIDTagManager
     End Sub
 
     ''' <summary>
-    ''' Returns 2 for a new tag and 1 for one still inside the timeout. It returns 0 for an expired
-    ''' tag and removes it, so the next call adds it again as new.
+    ''' Returns NewTag for a new tag and OldTag for one still inside the timeout. It returns
+    ''' NewPalette for an expired tag and removes it, so the next call adds it again as new.
     ''' </summary>
     Public Function UpsertTag(TagId As String) As Integer
         SyncLock m_sync
             If m_TagLocations.ContainsKey(TagId) Then
                 If m_TagLocations(TagId).IsExpired(TagTimeout_ms) Then
                     m_TagLocations.Remove(TagId)
-                    Return 0
+                    Return TagType.NewPalette
                 Else
-                    Return 1
+                    Return TagType.OldTag
                 End If
             Else
                 m_TagLocations.Add(TagId, New TagRecord(TagId))
-                Return 2
+                Return TagType.NewTag
             End If
         End SyncLock
     End Function
