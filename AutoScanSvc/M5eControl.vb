@@ -129,7 +129,7 @@ Public Class M5eControl
   Public ReadOnly Property IsConnected As Boolean
     Get
       ' A missing MercuryComm counts as not connected, so ThreadMain goes to DoConnect.
-      Return If(Me.mMercuryComm Is Nothing OrElse Not Me.mMercuryComm.IsConnected, False, True)
+      Return Me.mMercuryComm IsNot Nothing AndAlso Me.mMercuryComm.IsConnected
     End Get
   End Property ' IsConnected
 
@@ -230,7 +230,7 @@ Public Class M5eControl
 
     ' Disconnect comes before Stopped, so listeners see ConnectionStatusChanged(False) before the
     ' final state change.
-    Dim DisconnectResult As Integer = DoDisconnect()
+    DoDisconnect()
     Me.SetState(CtrlState.Stopped)
   End Sub ' ThreadMain
 
@@ -244,11 +244,9 @@ Public Class M5eControl
   End Sub ' SetState
 
   Private Sub DoConnect()
-    Dim NewControlState As Integer
     Dim strErr As String = Nothing
 
     ' Set the state to the connecting state.
-    NewControlState = CtrlState.Initializing
     Me.SetState(CtrlState.Initializing)
 
     ' On success this replaces mSerialNumber with the serial of FTDI device 0, so ConnectReader
@@ -264,17 +262,16 @@ Public Class M5eControl
   End Sub
 
   Private Sub ConnectReader()
-    Dim NewControlState As Integer
+    Dim BaudRate As Integer
     Dim strErr As String = Nothing
     Dim CfgSuccess As Boolean
 
-    NewControlState = CtrlState.Initializing
     Me.SetState(CtrlState.Initializing)
 
     If Not String.IsNullOrEmpty(mSerialNumber) Then
-      strErr = ConnectBySerialNumber(mSerialNumber, NewControlState)
+      strErr = ConnectBySerialNumber(mSerialNumber, BaudRate)
     ElseIf Not String.IsNullOrEmpty(mComPort) Then
-      strErr = ConnectByComPort(mComPort, NewControlState)
+      strErr = ConnectByComPort(mComPort, BaudRate)
     Else
       strErr = "ConnectReader: ComPort or SerialNumber missing."
     End If
@@ -294,7 +291,7 @@ Public Class M5eControl
       CfgSuccess = Me.mMercuryComm.BootFirmware()
 
       If CfgSuccess Then
-        CfgSuccess = Me.mMercuryComm.SetCurrentProtocol(5)
+        CfgSuccess = Me.mMercuryComm.SetCurrentProtocol(ProtocolValue.Gen2)
       End If
 
       If CfgSuccess Then
