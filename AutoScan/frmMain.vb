@@ -77,9 +77,9 @@ Public Class frmMain
 
     End Sub
 
-    Private Sub SetEditEnables(ByVal debug As Boolean)
-        GetConfigButton.Enabled = debug
-        SetConfigButton.Enabled = debug
+    Private Sub SetEditEnables(ByVal enabled As Boolean)
+        GetConfigButton.Enabled = enabled
+        SetConfigButton.Enabled = enabled
     End Sub
 
     Private Sub Monitor_StatusChanged(ByVal serviceName As String, ByVal status As ServiceProcess.ServiceControllerStatus)
@@ -88,7 +88,7 @@ Public Class frmMain
         '   before any winform calls are made.
         If Me.InvokeRequired = True Then
             'BeginInvoke is asynchronous
-            Dim asyncResult As System.IAsyncResult = Me.BeginInvoke(New RenleTro.Utility.ServiceMonitor.StatusChangedDelegate(AddressOf Monitor_StatusChanged), New Object() {serviceName, status})
+            Me.BeginInvoke(New RenleTro.Utility.ServiceMonitor.StatusChangedDelegate(AddressOf Monitor_StatusChanged), New Object() {serviceName, status})
         Else
             'handle the event
             If serviceName = SERVICENAME Then
