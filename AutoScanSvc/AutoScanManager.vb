@@ -178,7 +178,7 @@ Public Class AutoScanManager
                     stopping = True
                 Else
                     ' Wakes on shutdown, on a new event, or after one second at most.
-                    WaitHandle.WaitAny(waitHandles, 1000, True)
+                    WaitHandle.WaitAny(waitHandles, WaitInterval, True)
                 End If
             Catch ex As Exception
                 Log.Error("Exception occurred in Main Settings Manager Thread: {0}", ex)
